@@ -32,6 +32,7 @@ Public Class PpcsendTests
 			app.Kill()
 			app.WaitForExit()
 			listener.Stop()
+			Directory.Delete(folder, True)
 		End Try
 	End Function
 
