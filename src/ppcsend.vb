@@ -19,6 +19,8 @@ Module ppcsend
 		End If
 		Dim ip As String = ""
 		Dim sendcount As Int32
+		Dim remoteTCP As TcpClient = Nothing
+		Dim fs As StreamReader = Nothing
 		Try
 			Dim fsip As StreamReader = File.OpenText(ipfile)
 			ip = fsip.ReadLine
@@ -30,12 +32,12 @@ Module ppcsend
 				ip = "127.0.0.1"
 			End If
 			fsip.Close()
-			Dim remoteTCP As TcpClient = New TcpClient
+			remoteTCP = New TcpClient
 			' The connection is made before the data file is read. If the server is unreachable,
 			' the catch reports failure and nothing is read.
 			remoteTCP.Connect(ip, 7028)
 
-			Dim fs As StreamReader = File.OpenText(datafile)
+			fs = File.OpenText(datafile)
 			Dim content As String
 			Dim senddata As String = ""
 			While fs.Peek >= 0
@@ -60,6 +62,8 @@ Module ppcsend
 			MsgBox("向服务器" & ip & "发送" & Str(sendcount) & "条数据完毕。", MsgBoxStyle.OkOnly, "提示CF2")
 
 		Catch ex As Exception
+			If fs IsNot Nothing Then fs.Close()
+			If remoteTCP IsNot Nothing Then remoteTCP.Close()
 			MsgBox("向服务器" & ip & "发送数据失败,请开启后台数据接收或检查网络配置。", MsgBoxStyle.OkOnly, "错误CF2")
 		End Try
 	End Sub
