@@ -86,11 +86,8 @@ Namespace My.Resources
                 As System.Resources.ResourceManager
             Get
                 If _resMgr Is Nothing Then
-                    Dim temp_resMgr _
-                        As System.Resources.ResourceManager
-                    temp_resMgr = New System.Resources.ResourceManager( _
+                    _resMgr = New System.Resources.ResourceManager( _
                         "ppcsend.Resources", GetType(Resources).Assembly)
-                    _resMgr = temp_resMgr
                 End If
                 Return _resMgr
             End Get
